@@ -82,7 +82,7 @@ Partial Public Class Form1
         bolApriPrivata = False
         oldnick = nick
         AT(nick & " in attesa di connessione...")
-        wsClient.Connect("irc.azzurra.org", 6667)
+        wsClient.Connect(strServer, 6667)
     End Sub
 
     Private Sub wsClient_onConnect() Handles wsClient.onConnect
@@ -112,7 +112,7 @@ Partial Public Class Form1
         Dim o As Form
         Dim nomeutente As String
 
-        arrMsg = Split(strRicevuto, vbLf)
+        arrMsg = Split(Replace(strRicevuto, vbCr, ""), vbLf)
 
         k = UBound(arrMsg) - LBound(arrMsg)
 
@@ -246,7 +246,7 @@ Partial Public Class Form1
                             Case "TOPIC"
                                 'Topic del canale
                                 AT("TOPIC MESSAGE:")
-                                AT(processParam(prefix))
+                                AT(processParam(processRest(prefix)))
                             Case "331"
                                 ' Topic non settato
                                 AT("Topic non settato in " & processParam(processRest(prefix)))
@@ -353,12 +353,12 @@ Partial Public Class Form1
     End Sub
 
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
-        Dim pos As Integer = Application.ExecutablePath.LastIndexOf("\")
+        Dim pos As Integer = Application.ExecutablePath.LastIndexOf(Path.DirectorySeparatorChar)
         Dim oldfilename As String = Application.ExecutablePath.Substring(pos)
-        Dim z As String() = oldfilename.Split(New Char() {CType("\", Char)})
+        Dim z As String() = oldfilename.Split(New Char() {Path.DirectorySeparatorChar})
         Dim filechiudichat As String
-        filechiudichat = UCase(Application.ExecutablePath)
-        filechiudichat = filechiudichat.Replace(UCase(z(1)), "CHIUDICHAT.TXT")
+        filechiudichat = Application.ExecutablePath
+        filechiudichat = filechiudichat.Replace(z(1), "CHIUDICHAT.TXT")
         If File.Exists(filechiudichat) Then
             File.Delete(filechiudichat)
             bolChiudiForm = True
