@@ -28,7 +28,9 @@ Public Class ChatTest
             Dim t As New Thread(AddressOf Leggi)
             t.IsBackground = True
             t.Start()
-            AttendiRiga("JOIN #BraleVex")
+            Assert.Equal("NICK " & strNick, Riga())
+            Assert.StartsWith("USER " & strNick & " ", Riga())
+            Assert.Equal("JOIN #BraleVex", Riga())
         End If
     End Sub
 
@@ -114,21 +116,9 @@ Public Class ChatTest
 
     <Fact>
     Public Sub Job01_AvvioEIngresso()
-        nick = strNick
-        strServer = "127.0.0.2"
-        listener = New TcpListener(IPAddress.Parse(strServer), 6667)
-        listener.Start()
-        frm = New Form1
-        frm.Show()
+        Avvia()
         Assert.Equal("BraleVex Chat", frm.Text)
         Assert.Contains(strNick & " in attesa di connessione...", frm.Controls("TextBox1").Text)
-        server = listener.AcceptTcpClient()
-        Dim t As New Thread(AddressOf Leggi)
-        t.IsBackground = True
-        t.Start()
-        Assert.Equal("NICK " & strNick, Riga())
-        Assert.StartsWith("USER " & strNick & " ", Riga())
-        Assert.Equal("JOIN #BraleVex", Riga())
         AttendiTesto(frm, strNick & " connesso al server.")
         Invia(":irc.localhost 001 " & strNick & " :Welcome")
         AttendiTesto(frm, "Benvenuto in BraleVex.")
