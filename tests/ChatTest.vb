@@ -104,6 +104,17 @@ Public Class ChatTest
         End If
     End Sub
 
+    ' Enter e "Invia" mandano il testo al destinatario e lo mostrano; una casella vuota non manda nulla
+    Private Sub ProvaScrittura(ByVal f As Form, ByVal strDestinatario As String)
+        Scrivi(f, "prima", True)
+        Assert.Equal("PRIVMSG " & strDestinatario & " :prima", Riga())
+        AttendiTesto(f, ">> prima")
+        Scrivi(f, "   ", False)
+        Scrivi(f, "seconda", False)
+        Assert.Equal("PRIVMSG " & strDestinatario & " :seconda", Riga())
+        Assert.Equal("", f.Controls("txtChatMsg").Text)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
             If f.Name = "Privata" Then f.Close()
@@ -163,13 +174,7 @@ Public Class ChatTest
     <Fact>
     Public Sub Job05_ScritturaChatPubblica()
         Avvia()
-        Scrivi(frm, "prima", True)
-        Assert.Equal("PRIVMSG #BraleVex :prima", Riga())
-        AttendiTesto(frm, ">> prima")
-        Scrivi(frm, "   ", False)
-        Scrivi(frm, "seconda", False)
-        Assert.Equal("PRIVMSG #BraleVex :seconda", Riga())
-        Assert.Equal("", frm.Controls("txtChatMsg").Text)
+        ProvaScrittura(frm, "#BraleVex")
     End Sub
 
     <Fact>
@@ -245,14 +250,9 @@ Public Class ChatTest
     <Fact>
     Public Sub Job10_ScritturaPrivata()
         Avvia()
-        Dim priv As New Privata With {.Text = "alice_3339998888"}
-        priv.Show()
-        Scrivi(priv, "ciao alice", True)
-        Assert.Equal("PRIVMSG alice_3339998888 :ciao alice", Riga())
-        AttendiTesto(priv, "ciao alice")
-        Scrivi(priv, " ", False)
-        Scrivi(priv, "di nuovo", False)
-        Assert.Equal("PRIVMSG alice_3339998888 :di nuovo", Riga())
+        Invia(":alice_3339998888!~a@h PRIVMSG " & strNick & " :ciao mario")
+        Pompa(Function() Privata("alice_3339998888") IsNot Nothing, "la finestra Privata")
+        ProvaScrittura(Privata("alice_3339998888"), "alice_3339998888")
     End Sub
 
     <Fact>
