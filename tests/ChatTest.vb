@@ -90,6 +90,13 @@ Public Class ChatTest
         Return Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Name = "Privata" AndAlso f.Text = nome)
     End Function
 
+    ' alice scrive in privato: la sua finestra Privata
+    Private Function MessaggioPrivato(ByVal testo As String) As Form
+        Invia(":alice_3339998888!~a@h PRIVMSG " & strNick & " :" & testo)
+        Pompa(Function() Privata("alice_3339998888") IsNot Nothing, "la finestra Privata")
+        Return Privata("alice_3339998888")
+    End Function
+
     ' Genera un evento come farebbe l'utente (OnKeyDown, OnDoubleClick)
     Private Sub Evento(ByVal c As Control, ByVal metodo As String, ByVal e As EventArgs)
         GetType(Control).GetMethod(metodo, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, New Object() {e})
@@ -210,11 +217,8 @@ Public Class ChatTest
     <Fact>
     Public Sub Job08_MessaggioPrivatoRicevuto()
         Avvia()
-        Invia(":alice_3339998888!~a@h PRIVMSG " & strNick & " :ciao mario")
-        Pompa(Function() Privata("alice_3339998888") IsNot Nothing, "la finestra Privata")
-        AttendiTesto(Privata("alice_3339998888"), "<alice> ciao mario")
-        Invia(":alice_3339998888!~a@h PRIVMSG " & strNick & " :ancora")
-        AttendiTesto(Privata("alice_3339998888"), "<alice> ancora")
+        AttendiTesto(MessaggioPrivato("ciao mario"), "<alice> ciao mario")
+        AttendiTesto(MessaggioPrivato("ancora"), "<alice> ancora")
         Assert.Equal(1, Application.OpenForms.Cast(Of Form)().Count(Function(f) f.Name = "Privata" AndAlso f.Visible))
     End Sub
 
@@ -250,9 +254,7 @@ Public Class ChatTest
     <Fact>
     Public Sub Job10_ScritturaPrivata()
         Avvia()
-        Invia(":alice_3339998888!~a@h PRIVMSG " & strNick & " :ciao mario")
-        Pompa(Function() Privata("alice_3339998888") IsNot Nothing, "la finestra Privata")
-        ProvaScrittura(Privata("alice_3339998888"), "alice_3339998888")
+        ProvaScrittura(MessaggioPrivato("ciao mario"), "alice_3339998888")
     End Sub
 
     <Fact>
