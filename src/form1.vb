@@ -165,6 +165,9 @@ Partial Public Class Form1
                                     AT("< " & nomeutente & " >  " & processParam(processRest(prefix)))
                                 ElseIf processParam(prefix) = nick Then
                                     'è un messaggio privato
+                                    'attende che il timer apra la finestra già in attesa, poi cerca tra i form nel thread dell'interfaccia
+                                    Do While bolApriPrivata : Thread.Sleep(20) : Loop
+                                    Me.Invoke(New MethodInvoker(Sub()
                                     Dim bolTrovata As Boolean
                                     bolTrovata = False
                                     For Each o In Application.OpenForms
@@ -183,6 +186,7 @@ Partial Public Class Form1
                                         strTesto = processParam(processRest(prefix))
                                         bolApriPrivata = True
                                     End If
+                                    End Sub))
                                 Else
                                     AT("(!!!) <" & nomeutente & "> " & prefix)
                                 End If

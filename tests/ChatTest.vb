@@ -220,6 +220,13 @@ Public Class ChatTest
         AttendiTesto(MessaggioPrivato("ciao mario"), "<alice> ciao mario")
         AttendiTesto(MessaggioPrivato("ancora"), "<alice> ancora")
         Assert.Equal(1, Application.OpenForms.Cast(Of Form)().Count(Function(f) f.Name = "Privata" AndAlso f.Visible))
+        ' Piu' messaggi da mittenti nuovi prima del tick del timer: nessuno va perso, una finestra per mittente
+        Invia(":bea!~b@h PRIVMSG " & strNick & " :uno" & vbCrLf & ":bea!~b@h PRIVMSG " & strNick & " :due" & vbCrLf & ":carla!~c@h PRIVMSG " & strNick & " :tre")
+        Pompa(Function() Privata("carla") IsNot Nothing, "la finestra di carla")
+        AttendiTesto(Privata("bea"), "<bea> uno")
+        AttendiTesto(Privata("bea"), "<bea> due")
+        AttendiTesto(Privata("carla"), "<carla> tre")
+        Assert.Equal(3, Application.OpenForms.Cast(Of Form)().Count(Function(f) f.Name = "Privata"))
     End Sub
 
     <Fact>
