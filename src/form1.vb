@@ -99,7 +99,7 @@ Partial Public Class Form1
 
     Private Sub wsClient_onDataArrival(ByVal Data() As Byte, ByVal totBytes As Integer) Handles wsClient.onDataArrival
         Dim i As Integer
-        Dim intIndice As String
+        Dim intIndice As Integer
         Dim strMsgArray() As String
 
         Dim strRicevuto As String = wsClient.BytestoString(Data)
@@ -146,8 +146,8 @@ Partial Public Class Form1
                 prefix = ""
                 intIndice = InStr(commonmsg, " ")
                 If intIndice > 0 Then
-                    Dim inttemp As String = InStr(commonmsg, "!")
-                    If (CDbl(intIndice) < CDbl(inttemp)) Or inttemp <= 0 Then inttemp = intIndice
+                    Dim inttemp As Integer = InStr(commonmsg, "!")
+                    If (intIndice < inttemp) Or inttemp <= 0 Then inttemp = intIndice
                     nomeutente = Mid(commonmsg, 1, (inttemp - 1))
                     params = Mid(commonmsg, (intIndice + 1), (Len(commonmsg) - inttemp))
                     intIndice = InStr(params, " ")
