@@ -174,7 +174,7 @@ Partial Public Class Form1
                                         If o.Name = "Privata" Then
                                             If o.Text = nomeutente Then
                                                 bolTrovata = True
-                                                Dim frmPriv As New Privata
+                                                Dim frmPriv As Privata
                                                 frmPriv = o 'Cast del form
                                                 frmPriv.AT(processParam(processRest(prefix)))
                                                 Exit For
