@@ -133,7 +133,7 @@ Public Class ChatTest
     End Sub
 
     <Fact>
-    Public Sub Job01_AvvioEIngresso()
+    Public Sub AvvioEIngresso()
         Avvia()
         Assert.Equal("BraleVex Chat", frm.Text)
         Assert.Contains(strNick & " in attesa di connessione...", frm.Controls("TextBox1").Text)
@@ -145,27 +145,27 @@ Public Class ChatTest
     End Sub
 
     <Fact>
-    Public Sub Job02_ErroreSenzaServer()
+    Public Sub ErroreSenzaServer()
         Avvia(False)
         AttendiTesto(frm, "Errore: ")
     End Sub
 
     <Fact>
-    Public Sub Job02_ErroreSeIlServerChiude()
+    Public Sub ErroreSeIlServerChiude()
         Avvia()
         server.Close()
         AttendiTesto(frm, "Errore: ")
     End Sub
 
     <Fact>
-    Public Sub Job03_PingPong()
+    Public Sub PingPong()
         Avvia()
         Invia("PING :irc.localhost")
         Assert.Equal("PONG :irc.localhost", Riga())
     End Sub
 
     <Fact>
-    Public Sub Job04_LetturaChatPubblica()
+    Public Sub LetturaChatPubblica()
         Avvia()
         Invia(":alice!~a@h PRIVMSG #BraleVex :ciao a tutti, perché no?")
         AttendiTesto(frm, "< alice >  ciao a tutti, perché no?")
@@ -179,13 +179,13 @@ Public Class ChatTest
     End Sub
 
     <Fact>
-    Public Sub Job05_ScritturaChatPubblica()
+    Public Sub ScritturaChatPubblica()
         Avvia()
         ProvaScrittura(frm, "#BraleVex")
     End Sub
 
     <Fact>
-    Public Sub Job06_ListaUtenti()
+    Public Sub ListaUtenti()
         Avvia()
         Invia(":irc.localhost 353 " & strNick & " = #BraleVex :@carlo +dario " & strNick & " bob")
         Pompa(Function() Utenti() = "bob,carlo,dario," & strNick, "la lista dei NAMES")
@@ -206,7 +206,7 @@ Public Class ChatTest
     End Sub
 
     <Fact>
-    Public Sub Job07_NickRifiutato()
+    Public Sub NickRifiutato()
         Avvia()
         nick = "mario_nuovo"
         Invia(":irc.localhost 433 " & strNick & " mario_nuovo :Nickname already in use")
@@ -215,7 +215,7 @@ Public Class ChatTest
     End Sub
 
     <Fact>
-    Public Sub Job08_MessaggioPrivatoRicevuto()
+    Public Sub MessaggioPrivatoRicevuto()
         Avvia()
         AttendiTesto(MessaggioPrivato("ciao mario"), "<alice> ciao mario")
         AttendiTesto(MessaggioPrivato("ancora"), "<alice> ancora")
@@ -230,7 +230,7 @@ Public Class ChatTest
     End Sub
 
     <Fact>
-    Public Sub Job09_PrivataDaDoppioClick()
+    Public Sub PrivataDaDoppioClick()
         Avvia()
         Invia(":irc.localhost 353 " & strNick & " = #BraleVex :alice " & strNick)
         Pompa(Function() Utenti() = "alice," & strNick, "la lista dei NAMES")
@@ -259,13 +259,13 @@ Public Class ChatTest
     End Sub
 
     <Fact>
-    Public Sub Job10_ScritturaPrivata()
+    Public Sub ScritturaPrivata()
         Avvia()
         ProvaScrittura(MessaggioPrivato("ciao mario"), "alice_3339998888")
     End Sub
 
     <Fact>
-    Public Sub Job11_Chiusura()
+    Public Sub Chiusura()
         Avvia()
         frm.Close()
         ' Senza window manager (Xvfb) Mono non riporta lo stato Minimized: basta che resti aperta
