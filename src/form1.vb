@@ -106,7 +106,7 @@ Partial Public Class Form1
         Dim arrMsg() As String
         Dim k As Integer
         Dim commonmsg As String
-        Dim prefix As String
+        Dim argomenti As String
         Dim command As String
         Dim params As String
         Dim o As Form
@@ -143,7 +143,7 @@ Partial Public Class Form1
             ElseIf InStr(commonmsg, ":") > 0 Or InStr(commonmsg, "PART") > 0 Then
                 nomeutente = ""
                 params = ""
-                prefix = ""
+                argomenti = ""
                 intIndice = InStr(commonmsg, " ")
                 If intIndice > 0 Then
                     Dim inttemp As Integer = InStr(commonmsg, "!")
@@ -154,16 +154,16 @@ Partial Public Class Form1
                     If intIndice > 0 Then
                         'se ho piu di un parametro leggo il primo word separatamente (comando)
                         command = Strings.Left(params, intIndice - 1)
-                        prefix = Strings.Right(params, (Len(params) - intIndice))
+                        argomenti = Strings.Right(params, (Len(params) - intIndice))
                         Select Case command
                             Case "001"
                                 AT(nick & " Benvenuto in BraleVex.")
                             Case "NOTICE"
                             Case "PRIVMSG"
-                                If processParam(prefix) = "#BraleVex" Then
+                                If processParam(argomenti) = "#BraleVex" Then
                                     'messaggio sul canale pubblico, lo mostriamo nella finestra 
-                                    AT("< " & nomeutente & " >  " & processParam(processRest(prefix)))
-                                ElseIf processParam(prefix) = nick Then
+                                    AT("< " & nomeutente & " >  " & processParam(processRest(argomenti)))
+                                ElseIf processParam(argomenti) = nick Then
                                     'è un messaggio privato
                                     'attende che il timer apra la finestra già in attesa, poi cerca tra i form nel thread dell'interfaccia
                                     Do While bolApriPrivata : Thread.Sleep(20) : Loop
@@ -176,19 +176,19 @@ Partial Public Class Form1
                                                 bolTrovata = True
                                                 Dim frmPriv As Privata
                                                 frmPriv = o 'Cast del form
-                                                frmPriv.AT(processParam(processRest(prefix)))
+                                                frmPriv.AT(processParam(processRest(argomenti)))
                                                 Exit For
                                             End If
                                         End If
                                     Next
                                     If bolTrovata = False Then
                                         strN = nomeutente
-                                        strTesto = processParam(processRest(prefix))
+                                        strTesto = processParam(processRest(argomenti))
                                         bolApriPrivata = True
                                     End If
                                     End Sub))
                                 Else
-                                    AT("(!!!) <" & nomeutente & "> " & prefix)
+                                    AT("(!!!) <" & nomeutente & "> " & argomenti)
                                 End If
                             Case "JOIN"
                                 'Entra un utente nella chat
@@ -205,7 +205,7 @@ Partial Public Class Form1
                                 If lxb = -1 Then AL(nomeutente)
                             Case "QUIT"
                                 'Esce un utente dalla chat
-                                AT("** " & nomeutente & " è uscito da BraleVex (" & processParam(prefix) & ") **")
+                                AT("** " & nomeutente & " è uscito da BraleVex (" & processParam(argomenti) & ") **")
                                 Dim lxb As Integer = -1
                                 Do
                                     lxb += 1
@@ -217,7 +217,7 @@ Partial Public Class Form1
                                 If lxb > -1 Then RL(lxb)
                             Case "NICK"
                                 'Cambiato nickname
-                                AT("** " & nomeutente & " ha cambiato nick in " & processParam(prefix) & " **")
+                                AT("** " & nomeutente & " ha cambiato nick in " & processParam(argomenti) & " **")
                                 'Rimuove vecchio nome
                                 Dim lxb As Integer = -1
                                 Do
@@ -229,12 +229,12 @@ Partial Public Class Form1
                                 Loop While lstUsers.Items.Item(lxb) <> nomeutente
                                 If lxb > -1 Then
                                     RL(lxb)
-                                    AL(processParam(prefix))
+                                    AL(processParam(argomenti))
                                 End If
                             Case "PART"
                                 'Lasciata la chat
                                 ' Format: PART #canale [:comment]
-                                AT("** " & nomeutente & " è uscito " & prefix & " **")
+                                AT("** " & nomeutente & " è uscito " & argomenti & " **")
                                 'Rimuove vecchio nome
                                 Dim lxb As Integer = -1
                                 Do
@@ -250,16 +250,16 @@ Partial Public Class Form1
                             Case "TOPIC"
                                 'Topic del canale
                                 AT("TOPIC MESSAGE:")
-                                AT(processParam(processRest(prefix)))
+                                AT(processParam(processRest(argomenti)))
                             Case "331"
                                 ' Topic non settato
-                                AT("Topic non settato in " & processParam(processRest(prefix)))
+                                AT("Topic non settato in " & processParam(processRest(argomenti)))
                             Case "353"
                                 ' Lista dei nicknames del canale
                                 Dim nickk As String
                                 Dim params1 As String
 
-                                params1 = processParam(processRest(processRest(processRest(prefix))))
+                                params1 = processParam(processRest(processRest(processRest(argomenti))))
                                 Do
                                     nickk = processParam(params1)
                                     params1 = processRest(params1)
